@@ -12,10 +12,10 @@ Public Class frmBubble
     ''' area.
     ''' </summary>
     Private ButtonSize, PositionFix As Size 'in pixels
-    Private HighlightList As List(Of Point)
-    Private ButtonPattern As Size
+    Private HighlightList As New List(Of Point)
+    Private ButtonPattern As New Size(10, 12)
 
-    Private NewGameMenus() As MenuItem
+    Private NewGameMenus(BubbleCrusher.GameType.Continuous) As MenuItem
     Private SelectSkinMenus() As MenuItem
 
     Private CurrentSkin As Byte
@@ -92,11 +92,11 @@ Public Class frmBubble
     End Sub
 
     Private Sub frmBubble_Resize(sender As Object, e As System.EventArgs) Handles MyBase.Resize
-        ' Resize can fire while the form is still being set up, before NewGame has created a game.
-        If BubbleClass Is Nothing Then Exit Sub
         ' The bitmap is rebuilt at client size, and Paint copies it at the origin.
         BackBuffer = New Bitmap(Me.ClientSize.Width, Me.ClientSize.Height)
         BackBufferGraphics = Graphics.FromImage(BackBuffer)
+        ' Resize can fire while the form is still being set up, before NewGame has created a game.
+        If BubbleClass Is Nothing Then Exit Sub
 
         SetUpDrawSize()
         BubbleClass.SetUpColors(ButtonSize)
