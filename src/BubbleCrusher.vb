@@ -232,12 +232,13 @@ Public Class BubbleCrusher
 
     ''' <summary>
     ''' This runs after FallDown, so an empty bottom cell means the whole column is empty. Columns
-    ''' are checked from right to left, stopping before column 0. Each empty column is closed by
-    ''' moving every column to its left one step right and clearing column 0.
+    ''' are checked from left to right, starting after column 0. Each empty column is closed by
+    ''' moving every column to its left one step right and clearing column 0, so a column moved
+    ''' in is one already checked, and the empty columns gather at the left.
     ''' </summary>
     Private Sub GoRightOnEmpty()
         Dim i, j As Integer
-        For i = myFieldSize.Width - 1 To 1 Step -1
+        For i = 1 To myFieldSize.Width - 1
             If (GameMatrix(i, myFieldSize.Height - 1) = 0) Then
                 For j = 0 To myFieldSize.Height - 1
                     Dim x As Integer = i
