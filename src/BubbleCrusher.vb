@@ -91,11 +91,13 @@ Public Class BubbleCrusher
         myColorCount = ColorCount
         ' Skin indexes AvailableSkins in SetUpColors, so it must be below AvailableSkins.Length.
         myFieldSize = FieldSize : myBubbleSize = BubbleSize : CurrentSkin = Skin
-        ' CodeBase is a file URI, so the directory still carries a "file:\" prefix, which is
-        ' removed here.
+        ' CodeBase is a file URI, so the directory still carries a "file:\" prefix (on Mono "file:"
+        ' before the absolute path), which is removed here.
         Vars.AppPath = System.IO.Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly().GetName().CodeBase)
         If Vars.AppPath.StartsWith("file:\") Then
             Vars.AppPath = Vars.AppPath.Substring("file:\".Length)
+        ElseIf Vars.AppPath.StartsWith("file:") Then
+            Vars.AppPath = Vars.AppPath.Substring("file:".Length)
         End If
         SetUpColors()
         SetUpGameField()
@@ -369,8 +371,9 @@ Public Class BubbleCrusher
         Dim i As Integer = 0
         ReDim myButtonImage(0 To myColorCount - 1)
         For i = 0 To myColorCount - 1
-            ' For example, skin 2 and color 0 give "img\Atom\Atom-Red.jpg" under AppPath.
-            Dim imgFile As String = "img\" & myAvailableSkins(CurrentSkin) & "\" & myAvailableSkins(CurrentSkin) & "-" & myColorsFiles(i) & ".jpg"
+            ' For example, skin 2 and color 0 give "img/Atom/Atom-Red.jpg" under AppPath, with the
+            ' system's separator.
+            Dim imgFile As String = System.IO.Path.Combine("img", myAvailableSkins(CurrentSkin), myAvailableSkins(CurrentSkin) & "-" & myColorsFiles(i) & ".jpg")
             myButtonImage(i) = New Bitmap(Me.BubbleSize.Width, Me.BubbleSize.Height)
             tempGraphics = System.Drawing.Graphics.FromImage(myButtonImage(i))
             If System.IO.File.Exists(System.IO.Path.Combine(Vars.AppPath, imgFile)) Then
