@@ -195,10 +195,12 @@ Public Class frmBubble
 
     Private Sub mniWebsite_Click(sender As Object, e As System.EventArgs) Handles mniWebsite.Click
         Dim sInfo As New ProcessStartInfo
-        ' Shell execute hands the URL to the system's default browser.
+        ' Shell execute hands the URL to the system's default browser. Mono's shell execute fails on
+        ' a URL, so on Unix xdg-open, which opens the desktop's default browser, gets it itself.
         sInfo.UseShellExecute = True
         'url pointing to the website
         sInfo.FileName = "http://www.belbeno.example"
+        If Environment.OSVersion.Platform = PlatformID.Unix Then sInfo = New ProcessStartInfo("xdg-open", sInfo.FileName)
         System.Diagnostics.Process.Start(sInfo)
     End Sub
 
