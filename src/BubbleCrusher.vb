@@ -369,6 +369,12 @@ Public Class BubbleCrusher
 
     Public Sub SetUpColors()
         Dim i As Integer = 0
+        ' The images of the previous size or skin are released before they are replaced.
+        If myButtonImage IsNot Nothing Then
+            For Each OldImage As Bitmap In myButtonImage
+                OldImage.Dispose()
+            Next
+        End If
         ReDim myButtonImage(0 To myColorCount - 1)
         For i = 0 To myColorCount - 1
             ' For example, skin 2 and color 0 give "img/Atom/Atom-Red.jpg" under AppPath, with the
@@ -379,11 +385,16 @@ Public Class BubbleCrusher
             If System.IO.File.Exists(System.IO.Path.Combine(Vars.AppPath, imgFile)) Then
                 Dim b As New Bitmap(System.IO.Path.Combine(Vars.AppPath, imgFile))
                 tempGraphics.DrawImage(b, New Rectangle(0, 0, BubbleSize.Width, BubbleSize.Height), New Rectangle(0, 0, b.Width, b.Height), GraphicsUnit.Pixel)
+                ' Disposing the loaded image releases its file.
+                b.Dispose()
             Else
                 ' With no skin file, a plain circle is drawn, inset 2 pixels.
                 tempGraphics.Clear(Color.White)
-                tempGraphics.FillEllipse(New SolidBrush(myColors(i)), 2, 2, BubbleSize.Width - 4, BubbleSize.Height - 4)
+                Dim ColorBrush As New SolidBrush(myColors(i))
+                tempGraphics.FillEllipse(ColorBrush, 2, 2, BubbleSize.Width - 4, BubbleSize.Height - 4)
+                ColorBrush.Dispose()
             End If
+            tempGraphics.Dispose()
         Next
         RaiseEvent Redraw()
     End Sub

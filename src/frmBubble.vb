@@ -92,7 +92,14 @@ Public Class frmBubble
     End Sub
 
     Private Sub frmBubble_Resize(sender As Object, e As System.EventArgs) Handles MyBase.Resize
-        ' The bitmap is rebuilt at client size, and Paint copies it at the origin.
+        ' A minimised form has no client area to draw, and the board is rebuilt when it is restored.
+        If Me.WindowState = FormWindowState.Minimized Then Exit Sub
+        ' The bitmap is rebuilt at client size, and Paint copies it at the origin. The old one is
+        ' released first.
+        If BackBuffer IsNot Nothing Then
+            BackBufferGraphics.Dispose()
+            BackBuffer.Dispose()
+        End If
         BackBuffer = New Bitmap(Me.ClientSize.Width, Me.ClientSize.Height)
         BackBufferGraphics = Graphics.FromImage(BackBuffer)
         ' Resize can fire while the form is still being set up, before NewGame has created a game.
@@ -141,21 +148,27 @@ Public Class frmBubble
 
             ' Only groups of two or more cells get the score preview.
             If HighlightList.Count > 1 Then
-                .FillEllipse(New SolidBrush(Color.LightGray), PositionFix.Width + (HighlightList(0).X * ButtonSize.Width), PositionFix.Height + (HighlightList(0).Y * ButtonSize.Height), ButtonSize.Width, ButtonSize.Height)
+                .FillEllipse(Brushes.LightGray, PositionFix.Width + (HighlightList(0).X * ButtonSize.Width), PositionFix.Height + (HighlightList(0).Y * ButtonSize.Height), ButtonSize.Width, ButtonSize.Height)
 
+                Dim WhitePen As New Pen(Color.White, 4), BlackPen As New Pen(Color.Black, 2)
                 For Each Highlight In HighlightList
                     ' The wide white ring under the thin black one keeps the outline visible on
                     ' any bubble colour.
-                    .DrawEllipse(New Pen(Color.White, 4), PositionFix.Width + (Highlight.X * ButtonSize.Width), PositionFix.Height + (Highlight.Y * ButtonSize.Height), ButtonSize.Width, ButtonSize.Height)
-                    .DrawEllipse(New Pen(Color.Black, 2), PositionFix.Width + (Highlight.X * ButtonSize.Width), PositionFix.Height + (Highlight.Y * ButtonSize.Height), ButtonSize.Width, ButtonSize.Height)
+                    .DrawEllipse(WhitePen, PositionFix.Width + (Highlight.X * ButtonSize.Width), PositionFix.Height + (Highlight.Y * ButtonSize.Height), ButtonSize.Width, ButtonSize.Height)
+                    .DrawEllipse(BlackPen, PositionFix.Width + (Highlight.X * ButtonSize.Width), PositionFix.Height + (Highlight.Y * ButtonSize.Height), ButtonSize.Width, ButtonSize.Height)
                 Next
+                WhitePen.Dispose()
+                BlackPen.Dispose()
 
                 Dim MesssageSize As SizeF = .MeasureString(BubbleClass.GetCrushScore(HighlightList.Count), Me.Font)
                 ' Scales the font so the score fits the button with a 4-pixel margin. It is
-                ' measured again afterwards to centre the text.
+                ' measured again afterwards to centre the text. The font it replaces is released
+                ' unless it is the shared default font.
+                Dim OldFont As Font = Me.Font
                 Me.Font = New Font(Me.Font.Name, Me.Font.Size * Math.Min((ButtonSize.Width - 4) / MesssageSize.Width, (ButtonSize.Height - 4) / MesssageSize.Height), Me.Font.Style)
+                If OldFont IsNot Control.DefaultFont Then OldFont.Dispose()
                 MesssageSize = .MeasureString(BubbleClass.GetCrushScore(HighlightList.Count), Me.Font)
-                .DrawString(BubbleClass.GetCrushScore(HighlightList.Count), Me.Font, New SolidBrush(Color.Black), PositionFix.Width + (HighlightList(0).X * ButtonSize.Width) + ButtonSize.Width / 2 - MesssageSize.Width / 2, _
+                .DrawString(BubbleClass.GetCrushScore(HighlightList.Count), Me.Font, Brushes.Black, PositionFix.Width + (HighlightList(0).X * ButtonSize.Width) + ButtonSize.Width / 2 - MesssageSize.Width / 2, _
                                                                                                                   PositionFix.Height + (HighlightList(0).Y * ButtonSize.Height) + ButtonSize.Height / 2 - MesssageSize.Height / 2)
             End If
         End With
