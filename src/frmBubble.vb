@@ -160,16 +160,16 @@ Public Class frmBubble
                 WhitePen.Dispose()
                 BlackPen.Dispose()
 
-                Dim MesssageSize As SizeF = .MeasureString(BubbleClass.GetCrushScore(HighlightList.Count), Me.Font)
+                Dim MessageSize As SizeF = .MeasureString(BubbleClass.GetCrushScore(HighlightList.Count), Me.Font)
                 ' Scales the font so the score fits the button with a 4-pixel margin. It is
                 ' measured again afterwards to centre the text. The font it replaces is released
                 ' unless it is the shared default font.
                 Dim OldFont As Font = Me.Font
-                Me.Font = New Font(Me.Font.Name, Me.Font.Size * Math.Min((ButtonSize.Width - 4) / MesssageSize.Width, (ButtonSize.Height - 4) / MesssageSize.Height), Me.Font.Style)
+                Me.Font = New Font(Me.Font.Name, Me.Font.Size * Math.Min((ButtonSize.Width - 4) / MessageSize.Width, (ButtonSize.Height - 4) / MessageSize.Height), Me.Font.Style)
                 If OldFont IsNot Control.DefaultFont Then OldFont.Dispose()
-                MesssageSize = .MeasureString(BubbleClass.GetCrushScore(HighlightList.Count), Me.Font)
-                .DrawString(BubbleClass.GetCrushScore(HighlightList.Count), Me.Font, Brushes.Black, PositionFix.Width + (HighlightList(0).X * ButtonSize.Width) + ButtonSize.Width / 2 - MesssageSize.Width / 2, _
-                                                                                                                  PositionFix.Height + (HighlightList(0).Y * ButtonSize.Height) + ButtonSize.Height / 2 - MesssageSize.Height / 2)
+                MessageSize = .MeasureString(BubbleClass.GetCrushScore(HighlightList.Count), Me.Font)
+                .DrawString(BubbleClass.GetCrushScore(HighlightList.Count), Me.Font, Brushes.Black, PositionFix.Width + (HighlightList(0).X * ButtonSize.Width) + ButtonSize.Width / 2 - MessageSize.Width / 2, _
+                                                                                                                  PositionFix.Height + (HighlightList(0).Y * ButtonSize.Height) + ButtonSize.Height / 2 - MessageSize.Height / 2)
             End If
         End With
         Me.Refresh()
