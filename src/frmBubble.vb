@@ -31,7 +31,7 @@ Public Class frmBubble
             NewGameMenus(games).Text = games.ToString
             If games = BubbleCrusher.GameType.SuperShift Then NewGameMenus(games).Checked = True
             AddHandler NewGameMenus(games).Click, AddressOf NewGame_Click
-            mnuMain.MenuItems(0).MenuItems.Add(NewGameMenus(games))
+            mniNewGame.MenuItems.Add(NewGameMenus(games))
         Next
 
         Dim CurrentSkinIndex As Integer = 0
@@ -40,7 +40,7 @@ Public Class frmBubble
             SelectSkinMenus(CurrentSkinIndex) = New MenuItem
             SelectSkinMenus(CurrentSkinIndex).Text = Skin
             AddHandler SelectSkinMenus(CurrentSkinIndex).Click, AddressOf SelectSkin_Click
-            mnuMain.MenuItems(1).MenuItems(0).MenuItems.Add(SelectSkinMenus(CurrentSkinIndex))
+            mniSkin.MenuItems.Add(SelectSkinMenus(CurrentSkinIndex))
             CurrentSkinIndex += 1
         Next
     End Sub
